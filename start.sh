@@ -13,5 +13,5 @@ dotnet stubs/SqlServer/bin/Debug/net10.0/SqlServer.dll "Server=/run/mysqld/mysql
 fastcgi-mono-server4 /applications=/:$PWD/src /socket=tcp:127.0.0.1:9000 >mono.log 2>&1 &
 nginx -c $PWD/nginx.conf >nginx.log 2>&1 &
 jobs -p >run.pids
-until (echo >/dev/tcp/127.0.0.1/1433) 2>/dev/null; do sleep 1; done
+for i in {1..30}; do (echo >/dev/tcp/127.0.0.1/1433) 2>/dev/null && break; sleep 1; done
 curl -sf --retry 30 --retry-connrefused --retry-delay 1 -o /dev/null http://127.0.0.1:8080/track_QNo.aspx
