@@ -42,13 +42,15 @@ Partial Public Class track_QNo
                 ' Load reads the reader to the end and closes it. SQL Server output parameters
                 ' such as @ReturnID only get their values after that, so they are read later, not
                 ' here.
-                dt.Load(.ExecuteReader())
-                .Dispose()
+                Try
+                    dt.Load(.ExecuteReader())
+                Finally
+                    .Dispose()
+                    sqlcon.Dispose()
+                End Try
 
 
             End With
-
-            sqlcon.Dispose()
 
             Result = "" : RVVerifyID = ""
             ' Outcomes are read only when the procedure returned at least one row. With no rows,
