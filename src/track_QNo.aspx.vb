@@ -11,7 +11,7 @@ Partial Public Class track_QNo
         Dim Result As String
 
         If Request.QueryString("verifyid") IsNot Nothing Then
-            VerifyID = Request.QueryString("verifyid").ToString
+            VerifyID = Request.QueryString("verifyid")
         End If
 
 
